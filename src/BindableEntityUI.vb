@@ -24,7 +24,7 @@ Public Class EntityUI(Of TEntity As {Class, New})
     Public Property PictureURL() As String
     Public Property StatusSummary() As String
     Public Property DoNotRenderInDisplay() As New List(Of String)
-    Public Property DoNotRenderInInput() As List(Of String)
+    Public Property DoNotRenderInInput() As New List(Of String)
     ''' <summary>
     ''' Starts as a new TEntity, so rendering has an object to read even when no entity was
     ''' passed in.
@@ -84,7 +84,7 @@ Public Class EntityUI(Of TEntity As {Class, New})
             ' included.
             For Each prop As PropertyInfo In Entity.GetType.GetProperties()
 
-                If ShouldRender(prop) Then
+                If ShouldRender(prop) AndAlso Not DoNotRenderInDisplay.Contains(prop.Name) Then
 
                     lbl = New Label
                     lbl.Text = prop.Name
@@ -123,7 +123,7 @@ Public Class EntityUI(Of TEntity As {Class, New})
             pnl.ID = "pnl" & EntityName & "_Input"
 
             For Each prop As PropertyInfo In Entity.GetType.GetProperties()
-                If ShouldRender(prop) Then
+                If ShouldRender(prop) AndAlso Not DoNotRenderInInput.Contains(prop.Name) Then
 
                     ' Inputs are created from the property type alone; the entity's current
                     ' values are not put into them.
@@ -161,7 +161,7 @@ Public Class EntityUI(Of TEntity As {Class, New})
             Dim ctl As Control = Nothing
             pnl.ID = "pnl" & EntityName & "_Input"
 
-            For Each prop As PropertyInfo In Me.GetType.GetProperties()
+            For Each prop As PropertyInfo In Entity.GetType.GetProperties()
                 If ShouldRender(prop) Then
 
                     lbl = New Label
@@ -188,7 +188,10 @@ Public Class EntityUI(Of TEntity As {Class, New})
             pnl.Controls.Add(lbtnSave)
             pnl.Controls.Add(lbtnCancel)
 
-            Return ""
+            Dim html As New IO.StringWriter
+            pnl.RenderControl(New HtmlTextWriter(html))
+            If useLI Then Return "<li>" & html.ToString & "</li>"
+            Return html.ToString
         Catch ex As Exception
             Throw ex
         Finally
@@ -196,7 +199,16 @@ Public Class EntityUI(Of TEntity As {Class, New})
 
     End Function
     Public Overridable Function RenderList(Optional ByVal useLI As Boolean = True) As String
-        Return ""
+        ' RenderItem reads Entity, so each list entity stands in for it in turn.
+        Dim current As TEntity = Entity
+        Dim html As String = ""
+        For Each item As TEntity In List
+            Entity = item
+            html &= RenderItem(useLI)
+        Next
+        Entity = current
+        If useLI Then Return "<ul>" & html & "</ul>"
+        Return html
     End Function
 
     ''' <summary>
