@@ -162,7 +162,7 @@ Public Class EntityUI(Of TEntity As {Class, New})
             pnl.ID = "pnl" & EntityName & "_Input"
 
             For Each prop As PropertyInfo In Entity.GetType.GetProperties()
-                If ShouldRender(prop) Then
+                If ShouldRender(prop) AndAlso Not DoNotRenderInInput.Contains(prop.Name) Then
 
                     lbl = New Label
                     lbl.Text = prop.Name
@@ -274,18 +274,16 @@ Friend Class EntityUtility
         End If
         Return ctl
     End Function
-    Friend Shared Function GetInputControl(ByVal mode As InputMode) As Control
+    Friend Shared Function GetInputControl(ByVal mode As InputMode, ByVal name As String) As Control
 
         ' Modes with an empty Case keep this default text box.
         Dim cont As Control = New TextBox With {.TextMode = TextBoxMode.SingleLine, .CssClass = "EUI_Control"}
 
-        ' Keeps the inner text box and extender IDs distinct on a page, because PlaceHolder is
-        ' not a naming container. The counter is shared by all calls and never reset, so its
-        ' numbers keep growing across requests.
-        Static UniqueInt As Integer = 1
+        ' Inner text box and extender IDs come from the name, because PlaceHolder is not a naming
+        ' container; they stay the same on every request, so posted values bind.
         Select Case mode
             Case InputMode.SingleLineText
-                cont = New TextBox With {.TextMode = TextBoxMode.SingleLine}
+                cont = New TextBox With {.TextMode = TextBoxMode.SingleLine, .CssClass = "EUI_Control"}
             Case InputMode.MultiLineText
             Case InputMode.PhoneNumber
             Case InputMode.EmailAddress
@@ -294,21 +292,21 @@ Friend Class EntityUtility
             Case InputMode.AutoComplete
             Case InputMode.ListBox
             Case InputMode.DateSelect
-                Dim txt As New TextBox With {.ID = "txtDate_" & UniqueInt}
+                Dim txt As New TextBox With {.ID = "txtDate_" & name}
                 ' TargetControlID must equal the text box ID for the calendar to attach to it.
-                Dim ext As New AjaxControlToolkit.CalendarExtender With {.ID = "extDate_" & UniqueInt, .Format = "MM/dd/yyyy", .TargetControlID = txt.ID}
+                Dim ext As New AjaxControlToolkit.CalendarExtender With {.ID = "extDate_" & name, .Format = "MM/dd/yyyy", .TargetControlID = txt.ID}
                 cont = New PlaceHolder
                 cont.Controls.Add(txt)
                 cont.Controls.Add(ext)
             Case InputMode.TimeSelect
-                Dim txt As New TextBox With {.ID = "txtDate_" & UniqueInt}
-                Dim ext As New AjaxControlToolkit.CalendarExtender With {.ID = "extDate_" & UniqueInt, .Format = "MM/dd/yyyy", .TargetControlID = txt.ID}
+                Dim txt As New TextBox With {.ID = "txtDate_" & name}
+                Dim ext As New AjaxControlToolkit.CalendarExtender With {.ID = "extDate_" & name, .Format = "hh:mm tt", .TargetControlID = txt.ID}
                 cont = New PlaceHolder
                 cont.Controls.Add(txt)
                 cont.Controls.Add(ext)
             Case InputMode.DateTimeSelect
-                Dim txt As New TextBox With {.ID = "txtDate_" & UniqueInt}
-                Dim ext As New AjaxControlToolkit.CalendarExtender With {.ID = "extDate_" & UniqueInt, .Format = "MM/dd/yyyy", .TargetControlID = txt.ID}
+                Dim txt As New TextBox With {.ID = "txtDate_" & name}
+                Dim ext As New AjaxControlToolkit.CalendarExtender With {.ID = "extDate_" & name, .Format = "MM/dd/yyyy hh:mm tt", .TargetControlID = txt.ID}
                 cont = New PlaceHolder
                 cont.Controls.Add(txt)
                 cont.Controls.Add(ext)
@@ -323,9 +321,6 @@ Friend Class EntityUtility
             Case InputMode.FileUpload
             Case InputMode.Custom
         End Select
-
-        ' The counter advances on every call, including modes that do not use it.
-        UniqueInt += 1
         Return cont
 
     End Function
@@ -338,15 +333,16 @@ Friend Class EntityUtility
 
         Dim pnl As New PlaceHolder
 
-        Dim ctl As Control = EntityUtility.GetInputControl(Mode)
+        Dim ctl As Control = EntityUtility.GetInputControl(Mode, Label)
         ' Label must be a valid control ID and unique on the page. For date modes the ID lands
-        ' on the PlaceHolder, and the inner text box keeps its txtDate_n ID.
+        ' on the PlaceHolder, and the inner text box keeps its txtDate_Label ID.
         ctl.ID = "ctl" & Label
 
         pnl.Controls.Add(New LiteralControl("<div class='" & OuterDivCSS & "'>"))
         pnl.Controls.Add(New LiteralControl("<label class='" & LabelDivCSS & "'>" & Label & "</label>"))
+        pnl.Controls.Add(New LiteralControl("<div class='" & ControlDivCSS & "'>"))
         pnl.Controls.Add(ctl)
-        pnl.Controls.Add(New LiteralControl("</div>"))
+        pnl.Controls.Add(New LiteralControl("</div></div>"))
 
         Return pnl
 

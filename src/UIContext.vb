@@ -28,13 +28,14 @@ Public Class UIContext
 
         Dim pnl As New PlaceHolder
 
-        Dim ctl As Control = EntityUtility.GetInputControl(Mode)
+        Dim ctl As Control = EntityUtility.GetInputControl(Mode, Label)
         ctl.ID = "ctl" & Label
 
         pnl.Controls.Add(New LiteralControl("<div class='" & OuterDivCSS & "'>"))
         pnl.Controls.Add(New LiteralControl("<label class='" & LabelDivCSS & "'>" & Label & "</label>"))
+        pnl.Controls.Add(New LiteralControl("<div class='" & ControlDivCSS & "'>"))
         pnl.Controls.Add(ctl)
-        pnl.Controls.Add(New LiteralControl("</div>"))
+        pnl.Controls.Add(New LiteralControl("</div></div>"))
 
         Return pnl
 

@@ -70,6 +70,7 @@ Public Class EntityUITests
         Assert.IsType(Of CheckBox)(controls.Single(Function(c) c.ID = "ctlActive"))
         Dim dateBox As TextBox = controls.Single(Function(c) c.ID = "ctlJoined").Controls.OfType(Of TextBox).Single()
         Dim ext As AjaxControlToolkit.CalendarExtender = controls.OfType(Of AjaxControlToolkit.CalendarExtender).Single()
+        Assert.Equal("txtDate_Joined", dateBox.ID)
         Assert.Equal(dateBox.ID, ext.TargetControlID)
         Assert.Equal({"Save", "Cancel"}, controls.OfType(Of LinkButton).Select(Function(b) b.Text))
     End Sub
@@ -91,9 +92,10 @@ Public Class EntityUITests
     <Fact>
     Public Sub UIContextRendersOneLabelledInput()
         Using context As New UIContext
-            Dim row As Control = context.RenderInput("Email", InputMode.SingleLineText, OuterDivCSS:="row")
+            Dim row As Control = context.RenderInput("Email", InputMode.SingleLineText, OuterDivCSS:="row", ControlDivCSS:="field")
 
-            Assert.StartsWith("<div class='row'><label class='EUI_Label'>Email</label><input", Html(row))
+            Assert.StartsWith("<div class='row'><label class='EUI_Label'>Email</label><div class='field'><input", Html(row))
+            Assert.EndsWith("</div></div>", Html(row))
             Assert.IsType(Of TextBox)(Flatten(row).Single(Function(c) c.ID = "ctlEmail"))
         End Using
     End Sub
@@ -110,7 +112,7 @@ Public Class EntityUITests
         Assert.StartsWith("<ul><li><div id=""pnlCustomer_Input"">", list)
         Assert.EndsWith("</li></ul>", list)
         Assert.Equal(2, list.Split({"<li>"}, StringSplitOptions.None).Length - 1)
-        Assert.Contains(">Joined</label>", list)
+        Assert.Contains(">Joined</label><div class='EUI_Control'>", list)
         Assert.DoesNotContain("PictureURL", list)
         Assert.DoesNotContain("<li>", plain)
         Assert.Equal(2, plain.Split({">Name</span>"}, StringSplitOptions.None).Length - 1)
@@ -128,6 +130,7 @@ Public Class EntityUITests
         Dim inputIDs As List(Of String) = Flatten(ui.RenderInputPanel()).Select(Function(c) c.ID).ToList()
         Assert.DoesNotContain("ctlName", inputIDs)
         Assert.Contains("ctlActive", inputIDs)
+        Assert.DoesNotContain("ctlName", ui.RenderItem())
     End Sub
 
     <Fact>
