@@ -283,7 +283,6 @@ Friend Class EntityUtility
         ' container; they stay the same on every request, so posted values bind.
         Select Case mode
             Case InputMode.SingleLineText
-                cont = New TextBox With {.TextMode = TextBoxMode.SingleLine, .CssClass = "EUI_Control"}
             Case InputMode.MultiLineText
             Case InputMode.PhoneNumber
             Case InputMode.EmailAddress

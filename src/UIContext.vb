@@ -15,10 +15,6 @@ Public Class UIContext
         Dim o As New T
         Return o
     End Function
-    ''' <summary>
-    ''' Produces the same markup as EntityUtility.RenderInput. Keep the two in step so rows look
-    ''' alike.
-    ''' </summary>
     Public Function RenderInput(ByVal Label As String, _
                                        ByVal Mode As InputMode, _
                                        Optional ByVal DefaultValue As Object = Nothing, _
@@ -26,18 +22,7 @@ Public Class UIContext
                                        Optional ByVal LabelDivCSS As String = "EUI_Label", _
                                        Optional ByVal ControlDivCSS As String = "EUI_Control") As Control
 
-        Dim pnl As New PlaceHolder
-
-        Dim ctl As Control = EntityUtility.GetInputControl(Mode, Label)
-        ctl.ID = "ctl" & Label
-
-        pnl.Controls.Add(New LiteralControl("<div class='" & OuterDivCSS & "'>"))
-        pnl.Controls.Add(New LiteralControl("<label class='" & LabelDivCSS & "'>" & Label & "</label>"))
-        pnl.Controls.Add(New LiteralControl("<div class='" & ControlDivCSS & "'>"))
-        pnl.Controls.Add(ctl)
-        pnl.Controls.Add(New LiteralControl("</div></div>"))
-
-        Return pnl
+        Return EntityUtility.RenderInput(Label, Mode, DefaultValue, OuterDivCSS, LabelDivCSS, ControlDivCSS)
 
     End Function
 
