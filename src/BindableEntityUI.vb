@@ -134,12 +134,10 @@ Public Class EntityUI(Of TEntity As {Class, New})
                 End If
             Next
 
-            Dim doneButton As New LinkButton With {.Text = "Save", .CssClass = "EUI_Button"}
-            Dim lbtnSave As LinkButton = doneButton
+            Dim lbtnSave As New LinkButton With {.Text = "Save", .CssClass = "EUI_Button"}
             AddHandler lbtnSave.Click, AddressOf SaveEntity
 
-            Dim cancelButton As New LinkButton With {.Text = "Cancel", .CssClass = "EUI_Button"}
-            Dim lbtnCancel As LinkButton = cancelButton
+            Dim lbtnCancel As New LinkButton With {.Text = "Cancel", .CssClass = "EUI_Button"}
             AddHandler lbtnCancel.Click, AddressOf CancelSaveEntity
 
             pnl.Controls.Add(lbtnSave)
@@ -178,12 +176,10 @@ Public Class EntityUI(Of TEntity As {Class, New})
                 End If
             Next
 
-            Dim doneButton As New LinkButton With {.Text = "Save"}
-            Dim lbtnSave As LinkButton = doneButton
+            Dim lbtnSave As New LinkButton With {.Text = "Save"}
             AddHandler lbtnSave.Click, AddressOf SaveEntity
 
-            Dim cancelButton As New LinkButton With {.Text = "Cancel"}
-            Dim lbtnCancel As LinkButton = cancelButton
+            Dim lbtnCancel As New LinkButton With {.Text = "Cancel"}
 
             pnl.Controls.Add(lbtnSave)
             pnl.Controls.Add(lbtnCancel)
